@@ -113,11 +113,13 @@ Public Class SAT
                         End If
                         Cont += 1
                     Loop
+                    CargaCSD = True
                 End Using
             Else
                 cError = "No existe archivo"
             End If
         Catch ex As Exception
+            cError = ex.Message
         End Try
     End Function
     ''' <summary>

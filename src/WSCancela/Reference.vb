@@ -206,4 +206,10 @@ Namespace WSCancela
             End Get
         End Property
     End Class
+
+    ''' <summary>
+    ''' Handler signature for completion of an asynchronous CancelaCFDIs call.
+    ''' </summary>
+    <System.CodeDom.Compiler.GeneratedCodeAttribute("System.Web.Services", "4.0.30319.1")>  _
+    Public Delegate Sub CancelaCFDIsCompletedEventHandler(ByVal sender As Object, ByVal e As CancelaCFDIsCompletedEventArgs)
 End Namespace
