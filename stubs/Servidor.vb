@@ -96,7 +96,7 @@ Public Class Servidor
             cuerpo = New XElement(soap + "Fault", New XElement("faultcode", "soap:Client"), New XElement("faultstring", ex.Message))
         End Try
         Dim respuesta As New XElement(soap + "Envelope", New XAttribute(XNamespace.Xmlns + "soap", soap.NamespaceName), _
-            New XElement(soap + "Header", encabezado), New XElement(soap + "Body", cuerpo))
+            If(encabezado Is Nothing, Nothing, New XElement(soap + "Header", encabezado)), New XElement(soap + "Body", cuerpo))
         Dim datos() As Byte = Text.Encoding.UTF8.GetBytes(respuesta.ToString(SaveOptions.DisableFormatting))
         ctx.Response.StatusCode = estado
         ctx.Response.ContentType = "text/xml; charset=utf-8"
