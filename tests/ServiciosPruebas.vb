@@ -1,6 +1,3 @@
-Imports System.Net
-Imports System.Net.Sockets
-
 ''' <summary>
 ''' Los clientes SOAP contra el sustituto de stubs/, arrancado en un puerto libre de localhost.
 ''' </summary>
