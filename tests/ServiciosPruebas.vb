@@ -36,6 +36,10 @@ Public Class ServiciosPruebas
         Return New WSTimbrado.Service1 With {.Url = url, .AuthenticationHeaderValue = New WSTimbrado.AuthenticationHeader With {.UserName = "usuario", .Password = clave}}
     End Function
 
+    Private Function Pruebas() As WSTimbradoTST.ServicioTimbradoPruebas
+        Return New WSTimbradoTST.ServicioTimbradoPruebas With {.Url = url, .AuthenticationHeaderValue = New WSTimbradoTST.AuthenticationHeader With {.UserName = "usuario", .Password = "clave"}}
+    End Function
+
     Private Function Cancela(ByVal ParamArray uuids() As String) As String
         Dim cliente As New WSCancela.CancelaService With {.Url = url, .AuthenticationHeaderValue = New WSCancela.AuthenticationHeader With {.UserName = "usuario", .Password = "clave"}}
         Dim solicitud As New XElement("Cancelacion", From u In uuids Select New XElement("Folios", New XElement("UUID", u)))
@@ -55,7 +59,7 @@ Public Class ServiciosPruebas
 
     <Fact>
     Public Sub TimbraPruebas()
-        Dim cliente As New WSTimbradoTST.ServicioTimbradoPruebas With {.Url = url, .AuthenticationHeaderValue = New WSTimbradoTST.AuthenticationHeader With {.UserName = "usuario", .Password = "clave"}}
+        Dim cliente As WSTimbradoTST.ServicioTimbradoPruebas = Pruebas()
         Assert.NotEmpty(UUID(cliente.GeneraTimbre(comprobante)))
     End Sub
 
@@ -87,7 +91,7 @@ Public Class ServiciosPruebas
 
     <Fact>
     Public Async Function TimbraAsincrono() As Task
-        Dim cliente As New WSTimbradoTST.ServicioTimbradoPruebas With {.Url = url, .AuthenticationHeaderValue = New WSTimbradoTST.AuthenticationHeader With {.UserName = "usuario", .Password = "clave"}}
+        Dim cliente As WSTimbradoTST.ServicioTimbradoPruebas = Pruebas()
         Dim fin As New TaskCompletionSource(Of String)
         AddHandler cliente.GeneraTimbreCompleted, Sub(sender, e) fin.SetResult(e.Result)
         cliente.GeneraTimbreAsync(comprobante)
