@@ -68,7 +68,7 @@ Public Class SAT
                             ' "2009-12-31" does not. An end date shorter than four characters
                             ' throws, and the Catch below ends the whole load.
                             If fechaFinal.Substring(0, 4) > "2009" Then
-                                Ds = EjecutaSQL("Select EstadoCer from CSD where NoSerie=@NoSerie", 1, New Object() {New SQLiteParameter("@NoSerie", NoSerie)})
+                                Ds = EjecutaSQL("Select EstadoCer from CSD where NoSerie=@NoSerie", 1, New Object() {New SQLiteParameter("@NoSerie", CambiaCorchetes(NoSerie))})
                                 ' EjecutaSQL returns a DataSet with no tables when the query
                                 ' fails, so one table means the lookup ran.
                                 If Ds.Tables.Count = 1 Then
@@ -97,7 +97,7 @@ Public Class SAT
                                         ' first loaded values.
                                         If Not Ds.Tables(0).Rows(0)("EstadoCer").ToString.Trim = Estado Then
                                             sql.Append("Update CSD Set EstadoCer=@Estado where NoSerie=@NoSerie")
-                                            Valor = EjecutaSQLCmd(sql.ToString, 2, New Object() {New SQLiteParameter("@Estado", Estado), New SQLiteParameter("@NoSerie", NoSerie)})
+                                            Valor = EjecutaSQLCmd(sql.ToString, 2, New Object() {New SQLiteParameter("@Estado", Estado), New SQLiteParameter("@NoSerie", CambiaCorchetes(NoSerie))})
                                             If Valor = -1 Then
                                                 NoActStd += 1
                                             Else
@@ -140,7 +140,7 @@ Public Class SAT
                 ' NULL, so Vigente is 0.
                 sql.Append("select RFC,EstadoCer,Case When datetime(@fecha)  BETWEEN fechaInicialCer  and fechaFinalCer  Then 1 Else 0 End as Vigente")
                 sql.Append(" from CSD where NoSerie=@serie")
-                ds = EjecutaSQL(sql.ToString, 2, New Object() {New SQLiteParameter("@fecha", fecha), New SQLiteParameter("@serie", serie)})
+                ds = EjecutaSQL(sql.ToString, 2, New Object() {New SQLiteParameter("@fecha", fecha), New SQLiteParameter("@serie", CambiaCorchetes(serie))})
                 ' Only the first row for the serial is used.
                 If ds.Tables.Count = 1 AndAlso ds.Tables(0).Rows.Count > 0 Then
                     If ds.Tables(0).Rows(0)("RFC").ToString.Trim = RFC Then
@@ -289,17 +289,21 @@ Public Class SAT
                 Dim lCnx As New SQLiteConnection(lStrCnt)
                 Dim dad As New SQLiteDataAdapter(pStrSql, lCnx)
                 Dim i As Integer
-                If pNoParametros > 0 Then
-                    ' parmArray must hold at least pNoParametros items.
-                    For i = 0 To pNoParametros - 1
-                        dad.SelectCommand.Parameters.Add(parmArray(i))
-                    Next
-                End If
-                lCnx.Open()
-                dad.Fill(lDs)
-                dad.Dispose()
-                lCnx.Close()
-                lCnx = Nothing
+                Using lCnx
+                    Using dad
+                        If pNoParametros > 0 Then
+                            ' parmArray must hold at least pNoParametros items.
+                            For i = 0 To pNoParametros - 1
+                                dad.SelectCommand.Parameters.Add(parmArray(i))
+                            Next
+                        End If
+                        lCnx.Open()
+                        dad.Fill(lDs)
+                        dad.Dispose()
+                        lCnx.Close()
+                        lCnx = Nothing
+                    End Using
+                End Using
             End If
         Catch ex As Exception
             _cError = ex.Message
@@ -318,22 +322,26 @@ Public Class SAT
                 Dim LCmd As New SQLiteCommand()
                 Dim ltxn As Integer = 0
                 Dim i As Integer
-                lCnx.ConnectionString = lStrCnt
-                lCnx.Open()
-                LCmd.CommandText = pStrSql
-                If pNoParametros > 0 Then
-                    For i = 0 To pNoParametros - 1
-                        LCmd.Parameters.Add(parmArray(i))
-                    Next
-                End If
-                LCmd.Connection = lCnx
-                lRegAfec = LCmd.ExecuteNonQuery()
-                lCnx.Close()
-                ltxn = 0
-                lCnx.Dispose()
-                lCnx = Nothing
-                LCmd.Dispose()
-                LCmd = Nothing
+                Using lCnx
+                    Using LCmd
+                        lCnx.ConnectionString = lStrCnt
+                        lCnx.Open()
+                        LCmd.CommandText = pStrSql
+                        If pNoParametros > 0 Then
+                            For i = 0 To pNoParametros - 1
+                                LCmd.Parameters.Add(parmArray(i))
+                            Next
+                        End If
+                        LCmd.Connection = lCnx
+                        lRegAfec = LCmd.ExecuteNonQuery()
+                        lCnx.Close()
+                        ltxn = 0
+                        lCnx.Dispose()
+                        lCnx = Nothing
+                        LCmd.Dispose()
+                        LCmd = Nothing
+                    End Using
+                End Using
             End If
         Catch ex As Exception
             _cError = ex.Message

@@ -93,6 +93,8 @@ Public Class SATPruebas
 
     <Fact>
     Public Sub CargaSinArchivo()
+        Assert.False(sat.CargaCSD(Archivo(Encabezado, "1|2011-01-01|201|AAA010101AAA|A"), db))
+        Assert.NotEqual("", sat.cError)
         Assert.False(sat.CargaCSD(Path.Combine(dir, "no.txt"), db))
         Assert.Equal("No existe archivo", sat.cError)
         Assert.False(sat.CargaFolios(Path.Combine(dir, "no.txt"), db))
