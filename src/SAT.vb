@@ -320,7 +320,6 @@ Public Class SAT
             If _Tipo = "SQLite" Then
                 Dim lCnx As New SQLiteConnection()
                 Dim LCmd As New SQLiteCommand()
-                Dim ltxn As Integer = 0
                 Dim i As Integer
                 Using lCnx
                     Using LCmd
@@ -335,7 +334,6 @@ Public Class SAT
                         LCmd.Connection = lCnx
                         lRegAfec = LCmd.ExecuteNonQuery()
                         lCnx.Close()
-                        ltxn = 0
                         lCnx.Dispose()
                         lCnx = Nothing
                         LCmd.Dispose()
