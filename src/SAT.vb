@@ -63,7 +63,7 @@ Public Class SAT
                             Dim fechaFinal As String = lista(2).Trim
                             Dim RFC As String = lista(3).Trim
                             Dim Estado As String = lista(4).Trim
-                            Dim Ds As New DataSet
+                            Dim Ds As DataSet
                             ' This compares strings, not numbers, so "2012-01-01" passes and
                             ' "2009-12-31" does not. An end date shorter than four characters
                             ' throws, and the Catch below ends the whole load.
@@ -188,7 +188,6 @@ Public Class SAT
                             Dim Serie As String = lista(3).Trim
                             FolioIni = lista(4).Trim
                             FolioFin = lista(5).Trim
-                            ds = New DataSet
                             Dim sql As New Text.StringBuilder
                             sql.Append("Select RFC from Folios where RFC=@RFC and NoAprobacion=@NoApro and AnoAprobacion=@AnioApro and Serie=@Serie")
                             ds = EjecutaSQL(sql.ToString, 4, New Object() { _
