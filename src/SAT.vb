@@ -298,9 +298,6 @@ Public Class SAT
                         End If
                         lCnx.Open()
                         dad.Fill(lDs)
-                        dad.Dispose()
-                        lCnx.Close()
-                        lCnx = Nothing
                     End Using
                 End Using
             End If
@@ -332,11 +329,6 @@ Public Class SAT
                         End If
                         LCmd.Connection = lCnx
                         lRegAfec = LCmd.ExecuteNonQuery()
-                        lCnx.Close()
-                        lCnx.Dispose()
-                        lCnx = Nothing
-                        LCmd.Dispose()
-                        LCmd = Nothing
                     End Using
                 End Using
             End If
